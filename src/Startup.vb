@@ -54,15 +54,14 @@ Public Class Startup
             openFileDialog.Filter = "Excel files |*.xlsx"
             openFileDialog.Title = "Décomposition " + version
             Dim suplWork As frmSources
-            If (openFileDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK) Then
-                suplWork = New frmSources(Es, Context, openFileDialog.FileName)
-                ' Set after construction, so the frmSources constructor cannot use this value.
-                suplWork.version = version
-                ' ShowDialog is modal, so EntryMethod returns only after the form is closed.
-                suplWork.ShowDialog()
-            End If
             Try
-
+                If (openFileDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK) Then
+                    suplWork = New frmSources(Es, Context, openFileDialog.FileName)
+                    ' Set after construction, so the frmSources constructor cannot use this value.
+                    suplWork.version = version
+                    ' ShowDialog is modal, so EntryMethod returns only after the form is closed.
+                    suplWork.ShowDialog()
+                End If
             Catch ex As System.Exception
                 MessageBox.Show(ex.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Context.MustCancel = True
