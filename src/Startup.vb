@@ -53,14 +53,14 @@ Public Class Startup
             Dim openFileDialog As New OpenFileDialog()
             openFileDialog.Filter = "Excel files |*.xlsx"
             openFileDialog.Title = "Décomposition " + version
-            Dim suplWork As frmSources
+            Dim frm As frmSources
             Try
                 If (openFileDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK) Then
-                    suplWork = New frmSources(Es, Context, openFileDialog.FileName)
+                    frm = New frmSources(Es, Context, openFileDialog.FileName)
                     ' Set after construction, so the frmSources constructor cannot use this value.
-                    suplWork.version = version
+                    frm.version = version
                     ' ShowDialog is modal, so EntryMethod returns only after the form is closed.
-                    suplWork.ShowDialog()
+                    frm.ShowDialog()
                 End If
             Catch ex As System.Exception
                 MessageBox.Show(ex.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Error)
